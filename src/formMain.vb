@@ -586,13 +586,13 @@ Partial Public Class formMain
                 ' An empty value cell stands for records without a value, so it becomes an IsBlank
                 ' test instead of a comparison with "".
                 If row.GetRow.Cells(0).Text = "" Then     'Keine Angabe/Leer
-                    Crit(Cnt) = New Act.Framework.Lookups.Criteria(LogicalOperator.And, 0, 0, cc, OperatorEnum.IsBlank, ValueEnum.FieldReference)
+                    Crit(Cnt) = New Act.Framework.Lookups.Criteria(LogicalOperator.Or, 0, 0, cc, OperatorEnum.IsBlank, ValueEnum.FieldReference)
                 ElseIf ParseMultiSelect Then    'Mehrfachauswahl
                     ' A split value is only part of the stored text, so it is matched with
                     ' Contains.
-                    Crit(Cnt) = New Act.Framework.Lookups.Criteria(LogicalOperator.And, 0, 0, cc, OperatorEnum.Contains, row.GetRow.Cells(0).Text)
+                    Crit(Cnt) = New Act.Framework.Lookups.Criteria(LogicalOperator.Or, 0, 0, cc, OperatorEnum.Contains, row.GetRow.Cells(0).Text)
                 Else
-                    Crit(Cnt) = New Act.Framework.Lookups.Criteria(LogicalOperator.And, 0, 0, cc, OperatorEnum.EqualTo, row.GetRow.Cells(0).Text)
+                    Crit(Cnt) = New Act.Framework.Lookups.Criteria(LogicalOperator.Or, 0, 0, cc, OperatorEnum.EqualTo, row.GetRow.Cells(0).Text)
                 End If
                 Cnt += 1
             Next
