@@ -30,15 +30,12 @@ Namespace Act.Framework.Lookups
     Public Class Criteria
         ' Joins this criterion to the next one; None ends the list.
         Public Property LogicalOperator As LogicalOperator
-        Public ReadOnly Property OpenParen As Integer
-        Public ReadOnly Property CloseParen As Integer
         Public ReadOnly Property Column As CriteriaColumn
         Public ReadOnly Property [Operator] As OperatorEnum
         Public ReadOnly Property Value As Object
         Public Sub New(ByVal LogicalOperator As LogicalOperator, ByVal OpenParen As Integer, ByVal CloseParen As Integer, ByVal Column As CriteriaColumn, ByVal [Operator] As OperatorEnum, ByVal Value As Object)
+            ' Parentheses are not evaluated: the plug-in opens and closes none.
             Me.LogicalOperator = LogicalOperator
-            Me.OpenParen = OpenParen
-            Me.CloseParen = CloseParen
             Me.Column = Column
             Me.Operator = [Operator]
             Me.Value = Value

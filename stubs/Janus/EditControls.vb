@@ -3,14 +3,9 @@
 Namespace Janus.Windows.EditControls
     Public Class UIButton
         Inherits Button
-        Private _Icon As Icon
         ' The icon is shown before the text.
-        Public Property Icon As Icon
-            Get
-                Return _Icon
-            End Get
+        Public WriteOnly Property Icon As Icon
             Set(ByVal Value As Icon)
-                _Icon = Value
                 Image = If(Value Is Nothing, Nothing, Value.ToBitmap())
                 TextImageRelation = TextImageRelation.ImageBeforeText
             End Set

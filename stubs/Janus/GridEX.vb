@@ -50,37 +50,25 @@ Namespace Janus.Windows.GridEX
             MyBase.SelectionMode = DataGridViewSelectionMode.FullRowSelect
             SelectedItems = New GridEXSelectedItemCollection(Me)
         End Sub
-        Public Property AllowColumnDrag As Boolean
-            Get
-                Return AllowUserToOrderColumns
-            End Get
+        Public WriteOnly Property AllowColumnDrag As Boolean
             Set(ByVal Value As Boolean)
                 AllowUserToOrderColumns = Value
             End Set
         End Property
-        Public Property AllowEdit As InheritableBoolean
-            Get
-                Return If(Me.ReadOnly, InheritableBoolean.False, InheritableBoolean.True)
-            End Get
+        Public WriteOnly Property AllowEdit As InheritableBoolean
             Set(ByVal Value As InheritableBoolean)
                 Me.ReadOnly = Value = InheritableBoolean.False
             End Set
         End Property
         ' The columns fill the grid, their widths taken as proportions.
-        Public Property ColumnAutoResize As Boolean
-            Get
-                Return AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill
-            End Get
+        Public WriteOnly Property ColumnAutoResize As Boolean
             Set(ByVal Value As Boolean)
                 AutoSizeColumnsMode = If(Value, DataGridViewAutoSizeColumnsMode.Fill, DataGridViewAutoSizeColumnsMode.None)
             End Set
         End Property
-        Public Shadows Property SelectionMode As SelectionMode
-            Get
-                Return If(MultiSelect, SelectionMode.MultipleSelection, SelectionMode.SingleSelection)
-            End Get
+        Public Shadows WriteOnly Property SelectionMode As SelectionMode
             Set(ByVal Value As SelectionMode)
-                MultiSelect = Value = SelectionMode.MultipleSelection
+                MultiSelect = Value = Global.Janus.Windows.GridEX.SelectionMode.MultipleSelection
             End Set
         End Property
         ' Builds RootTable from the columns of the bound table.
@@ -128,44 +116,34 @@ Namespace Janus.Windows.GridEX
                 Return Column.DataPropertyName
             End Get
         End Property
-        Public Property Caption As String
-            Get
-                Return Column.HeaderText
-            End Get
+        Public WriteOnly Property Caption As String
             Set(ByVal Value As String)
                 Column.HeaderText = Value
             End Set
         End Property
         ' With ColumnAutoResize the width is the column's share of the grid.
-        Public Property Width As Integer
-            Get
-                Return Column.Width
-            End Get
+        Public WriteOnly Property Width As Integer
             Set(ByVal Value As Integer)
-                If Column.InheritedAutoSizeMode = DataGridViewAutoSizeColumnMode.Fill Then Column.FillWeight = Value Else Column.Width = Value
+                If Column.InheritedAutoSizeMode = DataGridViewAutoSizeColumnMode.Fill Then
+                    Column.FillWeight = Value
+                    Column.DataGridView.PerformLayout()
+                Else
+                    Column.Width = Value
+                End If
             End Set
         End Property
-        Public Property TextAlignment As TextAlignment
-            Get
-                Return CType(Array.IndexOf(Alignments, Column.DefaultCellStyle.Alignment), TextAlignment)
-            End Get
+        Public WriteOnly Property TextAlignment As TextAlignment
             Set(ByVal Value As TextAlignment)
                 Column.DefaultCellStyle.Alignment = Alignments(Value)
             End Set
         End Property
-        Public Property HeaderAlignment As TextAlignment
-            Get
-                Return CType(Array.IndexOf(Alignments, Column.HeaderCell.Style.Alignment), TextAlignment)
-            End Get
+        Public WriteOnly Property HeaderAlignment As TextAlignment
             Set(ByVal Value As TextAlignment)
                 Column.HeaderCell.Style.Alignment = Alignments(Value)
             End Set
         End Property
         ' Formats the value through IFormattable, so 0.25 with "##0.00 %" shows as 25.00 %.
-        Public Property FormatString As String
-            Get
-                Return Column.DefaultCellStyle.Format
-            End Get
+        Public WriteOnly Property FormatString As String
             Set(ByVal Value As String)
                 Column.DefaultCellStyle.Format = Value
             End Set
