@@ -100,7 +100,10 @@ Public Class HostRun
 
     ' A field of each record in the current lookup of the kind.
     Public Function Current(ByVal Kind As enumViewMode, ByVal Field As String) As String()
-        Dim List As IEnumerable(Of Act.Framework.MutableEntities.MutableEntity) = If(Kind = enumViewMode.Contacts, App.ApplicationState.CurrentContactList, If(Kind = enumViewMode.Companies, CType(App.ApplicationState.CurrentCompanyList, IEnumerable(Of Act.Framework.MutableEntities.MutableEntity)), App.ApplicationState.CurrentGroupList))
+        Dim State As ApplicationState = App.ApplicationState
+        Dim List As IEnumerable(Of Act.Framework.MutableEntities.MutableEntity) = State.CurrentGroupList
+        If Kind = enumViewMode.Contacts Then List = State.CurrentContactList
+        If Kind = enumViewMode.Companies Then List = State.CurrentCompanyList
         Return List.Select(Function(r) CStr(r.Fields.Item(Field, True))).OrderBy(Function(s) s).ToArray()
     End Function
 

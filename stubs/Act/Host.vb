@@ -67,7 +67,7 @@ Namespace Act.UI
         Public ReadOnly Property UILookupManager As UILookupManager
         Public ReadOnly Property UIContactManager As UIContactManager
         Public Property ActFramework As ActFramework
-        Public Property CurrentView As String
+        Public Property CurrentView As String = ViewNames(0)
         Private Shared ReadOnly ViewNames() As String = {"ContactDetailView", "ContactListView", "CompanyDetailView", "CompanyListView", "GroupDetailView", "GroupListView"}
         Private ReadOnly MainMenu As New MenuStrip()
         Private ReadOnly LogItem As ToolStripMenuItem
@@ -94,12 +94,9 @@ Namespace Act.UI
         Public Sub Logon(ByVal DataFile As String)
             Me.DataFile = DataFile
             ActFramework = New ActFramework(DataFile)
-            ApplicationState.CurrentContactQuery = New ContactLookup(ActFramework.Contacts.GetContacts(Nothing))
-            ApplicationState.CurrentContactList = ActFramework.Contacts.GetContacts(Nothing)
-            ApplicationState.CurrentCompanyQuery = New CompanyLookup(ActFramework.Companies.GetCompanies(Nothing))
-            ApplicationState.CurrentCompanyList = ActFramework.Companies.GetCompanies(Nothing)
-            ApplicationState.CurrentGroupQuery = New GroupLookup(ActFramework.Groups.GetGroups(Nothing))
-            ApplicationState.CurrentGroupList = ActFramework.Groups.GetGroups(Nothing)
+            UILookupManager.LookupContacts(ActFramework.Contacts.GetContacts(Nothing))
+            UILookupManager.LookupCompanies(New CompanyLookup(ActFramework.Companies.GetCompanies(Nothing)), False)
+            UILookupManager.LookupGroups(ActFramework.Groups.GetGroups(Nothing))
             LogItem.Text = "Log off"
             RaiseEvent AfterLogon(Me, EventArgs.Empty)
             ShowView(ViewNames(0))
