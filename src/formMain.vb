@@ -17,6 +17,9 @@ Partial Public Class formMain
     Private AM As ActManager
     Private VM As enumViewMode
     Private DT As DataTable
+    ' Set while a count runs. A field chosen or refresh pressed meanwhile only asks for another
+    ' run once this one is done.
+    Private Running, RunAgain As Boolean
 
     Public Sub New(ByVal ActManager As ActManager, ByVal ViewMode As enumViewMode)
         MyBase.New()
@@ -109,6 +112,11 @@ Partial Public Class formMain
 
         ' With no field selected the run ends without touching the grid.
         If Me.comboFields.SelectedValue Is Nothing Then Exit Sub
+        If Running Then
+            RunAgain = True
+            Exit Sub
+        End If
+        Running = True
 
         Me.Cursor = Cursors.WaitCursor
 
@@ -119,7 +127,7 @@ Partial Public Class formMain
             Dim RecordCounter, PercentRecors, ActPercent, Quantity As Integer
             Dim ParseMultiSelect As Boolean
             Dim sValue As String
-            Dim hashValue As Integer
+            Dim hashValue As String
             Dim arValues() As String
             Dim htTest As Hashtable
             Dim bLicenseTest As Boolean = False
@@ -183,7 +191,7 @@ Partial Public Class formMain
                                 ProgBar.Value = PercentRecors
                                 ' Runs only when the percent step changes, so at most about 100
                                 ' times per run. Pending UI input is also processed here while the
-                                ' loop is still going.
+                                ' loop is still going, so a new count asked for here waits for this one.
                                 Application.DoEvents()
                                 ActPercent = PercentRecors
                             End If
@@ -219,11 +227,11 @@ Partial Public Class formMain
 
                             For Each subValue As String In arValues
 
-                                ' The hashtable is keyed by the string's hash code, and the row
-                                ' stored under it holds the count for that value.
-                                hashValue = subValue.GetHashCode()
+                                ' The hashtable is keyed by the value itself, and the row stored
+                                ' under it holds the count for that value.
+                                hashValue = subValue
 
-                                'Hashwert im Hashtable vorhanden?
+                                'Wert im Hashtable vorhanden?
                                 If htTest.ContainsKey(hashValue) Then
 
                                     'Vorhanden: Anzahl eins addieren und Prozent neu rechnen
@@ -338,9 +346,9 @@ Partial Public Class formMain
 
                             For Each subValue As String In arValues
 
-                                hashValue = subValue.GetHashCode()
+                                hashValue = subValue
 
-                                'Hashwert im Hashtable vorhanden?
+                                'Wert im Hashtable vorhanden?
                                 If htTest.ContainsKey(hashValue) Then
 
                                     'Vorhanden: Anzahl eins addieren und Prozent neu rechnen
@@ -447,9 +455,9 @@ Partial Public Class formMain
 
                             For Each subValue As String In arValues
 
-                                hashValue = subValue.GetHashCode()
+                                hashValue = subValue
 
-                                'Hashwert im Hashtable vorhanden?
+                                'Wert im Hashtable vorhanden?
                                 If htTest.ContainsKey(hashValue) Then
 
                                     'Vorhanden: Anzahl eins addieren und Prozent neu rechnen
@@ -538,6 +546,11 @@ Partial Public Class formMain
         End Try
 
         Me.Cursor = Cursors.Default
+        Running = False
+        If RunAgain Then
+            RunAgain = False
+            Start()
+        End If
 
     End Sub
 
@@ -554,6 +567,7 @@ Partial Public Class formMain
     Private Sub Grid_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Grid.DoubleClick
 
         ' A double click searches only the clicked value, whatever was selected before.
+        If Grid.GetRow Is Nothing Then Exit Sub
         Grid.SelectedItems.Clear()
         Grid.SelectedItems.Add(Grid.GetRow.Position)
         StartLookUp()
@@ -562,6 +576,7 @@ Partial Public Class formMain
 
     Private Sub StartLookUp()
         If Me.comboFields.SelectedValue Is Nothing Then Exit Sub
+        If Grid.SelectedItems.Count = 0 Then Exit Sub
 
         Me.Cursor = Cursors.WaitCursor
 
@@ -678,15 +693,15 @@ Partial Public Class formMain
 
                 ' Encoding.Default is the system ANSI code page, so the file is not written as
                 ' UTF-8.
-                Dim sw As New System.IO.StreamWriter(Me.SaveFileDialog.FileName, False, System.Text.Encoding.Default)
+                Using sw As New System.IO.StreamWriter(Me.SaveFileDialog.FileName, False, System.Text.Encoding.Default)
 
-                For Each row As Janus.Windows.GridEX.GridEXRow In Me.Grid.GetRows
-                    ' Only the value is quoted. Fields are separated by ";", and count and percent
-                    ' are written as the grid displays them, so percent keeps its "%" form.
-                    sw.WriteLine("""" & row.Cells("Value").Text & """" & ";" & row.Cells("Count").Text & ";" & row.Cells("Percent").Text)
-                Next
+                    For Each row As Janus.Windows.GridEX.GridEXRow In Me.Grid.GetRows
+                        ' Only the value is quoted. Fields are separated by ";", and count and percent
+                        ' are written as the grid displays them, so percent keeps its "%" form.
+                        sw.WriteLine("""" & row.Cells("Value").Text & """" & ";" & row.Cells("Count").Text & ";" & row.Cells("Percent").Text)
+                    Next
 
-                sw.Close()
+                End Using
                 If Me.AM.Language = enumLanguage.de Then
                     MsgBox("Fertig.")
                 Else
@@ -694,7 +709,7 @@ Partial Public Class formMain
                 End If
 
             Catch ex As Exception
-
+                MsgBox("Export -> " & ex.Message)
             End Try
         End If
 

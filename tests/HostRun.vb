@@ -92,9 +92,9 @@ Public Class HostRun
         Return Window.Grid.GetRows().Select(Function(r) r.Cells(0).Text & "|" & r.Cells(1).Text & "|" & r.Cells(2).Text).ToArray()
     End Function
 
-    ' Double-clicks the row that shows the value.
+    ' Double-clicks the row that shows the value; with Nothing, the grid wherever it stands.
     Public Shared Sub DoubleClick(ByVal Window As formMain, ByVal Value As String)
-        Window.Grid.CurrentCell = Window.Grid.GetRows().Where(Function(r) r.Cells(0).Text = Value).Select(Function(r) Window.Grid.Rows(r.Position).Cells(0)).First()
+        If Value IsNot Nothing Then Window.Grid.CurrentCell = Window.Grid.GetRows().Where(Function(r) r.Cells(0).Text = Value).Select(Function(r) Window.Grid.Rows(r.Position).Cells(0)).First()
         GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Window.Grid, {EventArgs.Empty})
     End Sub
 

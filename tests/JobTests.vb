@@ -117,6 +117,26 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub Count_AFieldChosenWhileTheCountRuns_IsCountedOnceItIsDone()
+        Dim Cities As String = String.Concat(Enumerable.Range(0, 200).Select(Function(i) "<contact CONTACT.CITY='" & If(i Mod 4 = 0, "b", "a") & "'/>"))
+        Using Host As New HostRun(Fields & Cities)
+            Host.Click("ContactDetailToolBar", "ContactFieldStatistic", Sub(Window)
+                                                                             Dim Clicked As Boolean = False
+                                                                             ' The choice waits in the queue until the run, half done, lets input through.
+                                                                             AddHandler Window.ProgBar.Invalidated, Sub()
+                                                                                                                        If Clicked OrElse Window.ProgBar.Value <> 50 Then Exit Sub
+                                                                                                                        Clicked = True
+                                                                                                                        Window.BeginInvoke(New Action(Sub() HostRun.Choose(Window, "Status")))
+                                                                                                                    End Sub
+                                                                             HostRun.Choose(Window, "City")
+                                                                             Assert.True(Clicked)
+                                                                             Assert.Equal({"|200|100.00 %"}, HostRun.Rows(Window))
+                                                                         End Sub)
+            Assert.Empty(Host.Messages)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Count_OfCompaniesAndGroups_ReadsTheUserNamesOfTheRecords()
         Using Host As New HostRun(Data, "de-DE")
             Host.Click("CompanyDetailToolBar", "CompanyFieldStatistic", Sub(Window)
@@ -175,6 +195,8 @@ Public Class JobTests
     Public Sub Lookup_DoubleClickFindsTheRecordsOfTheValue_NarrowedWithinTheCurrentLookup()
         Using Host As New HostRun(Data)
             Host.Click("ContactDetailToolBar", "ContactFieldStatistic", Sub(Window)
+                                                                             HostRun.DoubleClick(Window, Nothing)
+                                                                             Assert.Equal(6, Host.Current(enumViewMode.Contacts, "CONTACT.CONTACT").Length)
                                                                              HostRun.Choose(Window, "City")
                                                                              HostRun.DoubleClick(Window, "Berlin")
                                                                              Assert.Equal({"c1", "c2", "c4"}, Host.Current(enumViewMode.Contacts, "CONTACT.CONTACT"))
@@ -224,6 +246,17 @@ Public Class JobTests
                                                                          End Sub)
             Assert.Equal({"""Berlin"";3;50.00 %", """Bonn"";2;33.33 %", """"";1;16.67 %"}, File.ReadAllLines(CsvFile))
             Assert.Equal({"Ready."}, Host.Messages)
+            ' A file that another program holds can't be written, and the window says so.
+            Using Lock As New FileStream(CsvFile, FileMode.Open, FileAccess.Read, FileShare.None)
+                Host.Click("ContactDetailToolBar", "ContactFieldStatistic", Sub(Window)
+                                                                                 HostRun.Choose(Window, "City")
+                                                                                 Host.SaveAs = CsvFile
+                                                                                 Window.SaveFileDialog.OverwritePrompt = False ' as if the user agreed to replace it
+                                                                                 Window.cmdExport.PerformClick()
+                                                                             End Sub)
+            End Using
+            Assert.Equal(2, Host.Messages.Count)
+            Assert.StartsWith("Export -> ", Host.Messages(1))
         End Using
     End Sub
 
