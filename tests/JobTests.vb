@@ -239,21 +239,18 @@ Public Class JobTests
     Public Sub Export_WritesTheRowsShownAsCsv()
         Dim CsvFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".csv")
         Using Host As New HostRun(Data)
-            Host.Click("ContactDetailToolBar", "ContactFieldStatistic", Sub(Window)
-                                                                             HostRun.Choose(Window, "City")
-                                                                             Host.SaveAs = CsvFile
-                                                                             Window.cmdExport.PerformClick()
-                                                                         End Sub)
+            Dim Export As Action(Of formMain) = Sub(Window)
+                                                    HostRun.Choose(Window, "City")
+                                                    Host.SaveAs = CsvFile
+                                                    Window.SaveFileDialog.OverwritePrompt = False ' as if the user agreed to replace the file
+                                                    Window.cmdExport.PerformClick()
+                                                End Sub
+            Host.Click("ContactDetailToolBar", "ContactFieldStatistic", Export)
             Assert.Equal({"""Berlin"";3;50.00 %", """Bonn"";2;33.33 %", """"";1;16.67 %"}, File.ReadAllLines(CsvFile))
             Assert.Equal({"Ready."}, Host.Messages)
             ' A file that another program holds can't be written, and the window says so.
             Using Lock As New FileStream(CsvFile, FileMode.Open, FileAccess.Read, FileShare.None)
-                Host.Click("ContactDetailToolBar", "ContactFieldStatistic", Sub(Window)
-                                                                                 HostRun.Choose(Window, "City")
-                                                                                 Host.SaveAs = CsvFile
-                                                                                 Window.SaveFileDialog.OverwritePrompt = False ' as if the user agreed to replace it
-                                                                                 Window.cmdExport.PerformClick()
-                                                                             End Sub)
+                Host.Click("ContactDetailToolBar", "ContactFieldStatistic", Export)
             End Using
             Assert.Equal(2, Host.Messages.Count)
             Assert.StartsWith("Export -> ", Host.Messages(1))
