@@ -127,7 +127,6 @@ Partial Public Class formMain
             Dim RecordCounter, PercentRecors, ActPercent, Quantity As Integer
             Dim ParseMultiSelect As Boolean
             Dim sValue As String
-            Dim hashValue As String
             Dim arValues() As String
             Dim htTest As Hashtable
             Dim bLicenseTest As Boolean = False
@@ -229,13 +228,11 @@ Partial Public Class formMain
 
                                 ' The hashtable is keyed by the value itself, and the row stored
                                 ' under it holds the count for that value.
-                                hashValue = subValue
-
                                 'Wert im Hashtable vorhanden?
-                                If htTest.ContainsKey(hashValue) Then
+                                If htTest.ContainsKey(subValue) Then
 
                                     'Vorhanden: Anzahl eins addieren und Prozent neu rechnen
-                                    DR = CType(htTest.Item(hashValue), System.Data.DataRow)
+                                    DR = CType(htTest.Item(subValue), System.Data.DataRow)
                                     DR.Item(1) += 1
                                     ' The share is the count over the number of records, not over
                                     ' the number of values. When multiselect values are split, a
@@ -268,7 +265,7 @@ Partial Public Class formMain
                                         DT.Rows.Add(DR)
 
                                         'Und dem Hashtable zufügen
-                                        htTest.Add(hashValue, DR)
+                                        htTest.Add(subValue, DR)
 
                                     End If
 
@@ -346,13 +343,11 @@ Partial Public Class formMain
 
                             For Each subValue As String In arValues
 
-                                hashValue = subValue
-
                                 'Wert im Hashtable vorhanden?
-                                If htTest.ContainsKey(hashValue) Then
+                                If htTest.ContainsKey(subValue) Then
 
                                     'Vorhanden: Anzahl eins addieren und Prozent neu rechnen
-                                    DR = CType(htTest.Item(hashValue), System.Data.DataRow)
+                                    DR = CType(htTest.Item(subValue), System.Data.DataRow)
                                     DR.Item(1) += 1
                                     DR.Item(2) = DR.Item(1) / Quantity
 
@@ -377,7 +372,7 @@ Partial Public Class formMain
                                         DT.Rows.Add(DR)
 
                                         'Und dem Hashtable zufügen
-                                        htTest.Add(hashValue, DR)
+                                        htTest.Add(subValue, DR)
 
                                     End If
 
@@ -455,13 +450,11 @@ Partial Public Class formMain
 
                             For Each subValue As String In arValues
 
-                                hashValue = subValue
-
                                 'Wert im Hashtable vorhanden?
-                                If htTest.ContainsKey(hashValue) Then
+                                If htTest.ContainsKey(subValue) Then
 
                                     'Vorhanden: Anzahl eins addieren und Prozent neu rechnen
-                                    DR = CType(htTest.Item(hashValue), System.Data.DataRow)
+                                    DR = CType(htTest.Item(subValue), System.Data.DataRow)
                                     DR.Item(1) += 1
                                     DR.Item(2) = DR.Item(1) / Quantity
 
@@ -486,7 +479,7 @@ Partial Public Class formMain
                                         DT.Rows.Add(DR)
 
                                         'Und dem Hashtable zufügen
-                                        htTest.Add(hashValue, DR)
+                                        htTest.Add(subValue, DR)
 
                                     End If
 
