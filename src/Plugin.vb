@@ -58,7 +58,7 @@ Public Class Plugin
     End Sub
     Public Sub CompaniesToContact(ByVal Text As String)
         If Not AM.gLicenser.Licensed Then
-            If AM.Language = enumActVersion.German Then MsgBox("Nur in der Field Statistic Vollversion verfügbar.") Else MsgBox("Only available in the full version of Field Statistic.")
+            If AM.Language = enumLanguage.de Then MsgBox("Nur in der Field Statistic Vollversion verfügbar.") Else MsgBox("Only available in the full version of Field Statistic.")
             Exit Sub
         End If
         Windows.Forms.Form.ActiveForm.Cursor = Cursors.WaitCursor
@@ -80,7 +80,7 @@ Public Class Plugin
             _App.UILookupManager.LookupContacts(contacts)
             _App.UIContactManager.ShowDetailView()
         Else
-            If AM.Language = enumActVersion.German Then MsgBox("Keine Kontakte gefunden.") Else MsgBox("No contacts found.")
+            If AM.Language = enumLanguage.de Then MsgBox("Keine Kontakte gefunden.") Else MsgBox("No contacts found.")
         End If
     End Sub
     Private Sub _App_CurrentViewChanged(ByVal sender As Object, ByVal e As EventArgs) Handles _App.CurrentViewChanged
@@ -99,7 +99,7 @@ Public Class Plugin
                 AM.AddButton(AM(enumNames.GroupDetailToolBar), "GroupFieldStatistic", "Field Statistic", "Field Statistic", AM.GetIconFromRessource("FieldStatistic.ico"), AddressOf GroupButtonClick)
             If Not AM.ButtonExists(AM(enumNames.GroupListToolBar), "GroupListFieldStatistic") Or FirstTime Then _
                 AM.AddButton(AM(enumNames.GroupListToolBar), "GroupListFieldStatistic", "Field Statistic", "Field Statistic", AM.GetIconFromRessource("FieldStatistic.ico"), AddressOf GroupButtonClick)
-            If AM.Language = enumActVersion.German Then
+            If AM.Language = enumLanguage.de Then
                 If Not AM.ButtonExists(AM(enumNames.CompanyListToolBar), "CompaniesToContact") Or FirstTime Then AM.AddButton(AM(enumNames.CompanyListToolBar), "CompaniesToContact", "Companies to Contact", "Kontakte zu Firmen suchen", AM.GetIconFromRessource("CompanyToContactView.ico"), AddressOf CompaniesToContact)
             Else
                 If Not AM.ButtonExists(AM(enumNames.CompanyListToolBar), "CompaniesToContact") Or FirstTime Then AM.AddButton(AM(enumNames.CompanyListToolBar), "CompaniesToContact", "Companies to Contact", "Companies to Contact Lookup", AM.GetIconFromRessource("CompanyToContactView.ico"), AddressOf CompaniesToContact)
