@@ -124,7 +124,7 @@ Partial Public Class formMain
 
             Dim Field As String = CType(Me.comboFields.SelectedValue, String)
             Dim DR As DataRow
-            Dim RecordCounter, PercentRecors, ActPercent, Quantity As Integer
+            Dim RecordCounter, PercentRecords, ActPercent, Quantity As Integer
             Dim ParseMultiSelect As Boolean
             Dim sValue As String
             Dim arValues() As String
@@ -145,7 +145,7 @@ Partial Public Class formMain
             End If
 
             ProgBar.Value = 0
-            PercentRecors = 0
+            PercentRecords = 0
             ActPercent = 0
             RecordCounter = 0
 
@@ -180,19 +180,19 @@ Partial Public Class formMain
                                 ' Percent of records done. With 1000 records, record 250 gives 250
                                 ' \ 10 = 25. Under 100 records the branch below keeps it at 0
                                 ' until the bar is set to 100 after the loop.
-                                PercentRecors = CType(RecordCounter \ (maxCount / 100), Integer)
-                                If PercentRecors > 100 Then PercentRecors = 100
+                                PercentRecords = CType(RecordCounter \ (maxCount / 100), Integer)
+                                If PercentRecords > 100 Then PercentRecords = 100
                             Else
-                                PercentRecors = 0
+                                PercentRecords = 0
                             End If
                             'Aktualisierung nur wenn sich der Wert geändert hat
-                            If ActPercent <> PercentRecors Then
-                                ProgBar.Value = PercentRecors
+                            If ActPercent <> PercentRecords Then
+                                ProgBar.Value = PercentRecords
                                 ' Runs only when the percent step changes, so at most about 100
                                 ' times per run. Pending UI input is also processed here while the
                                 ' loop is still going, so a new count asked for here waits for this one.
                                 Application.DoEvents()
-                                ActPercent = PercentRecors
+                                ActPercent = PercentRecords
                             End If
 
                             'Wert ermitteln
@@ -306,16 +306,16 @@ Partial Public Class formMain
                             'ProgressBar
                             If maxCount \ 100 <> 0 Then  'nicht durch null, wenn es weniger als 100 Firmen sind
                                 ' Same progress rule as for contacts.
-                                PercentRecors = CType(RecordCounter \ (maxCount / 100), Integer)
-                                If PercentRecors > 100 Then PercentRecors = 100
+                                PercentRecords = CType(RecordCounter \ (maxCount / 100), Integer)
+                                If PercentRecords > 100 Then PercentRecords = 100
                             Else
-                                PercentRecors = 0
+                                PercentRecords = 0
                             End If
                             'Aktualisierung nur wenn sich der Wert geändert hat
-                            If ActPercent <> PercentRecors Then
-                                ProgBar.Value = PercentRecors
+                            If ActPercent <> PercentRecords Then
+                                ProgBar.Value = PercentRecords
                                 Application.DoEvents()
-                                ActPercent = PercentRecors
+                                ActPercent = PercentRecords
                             End If
 
                             'Wert ermitteln
@@ -413,16 +413,16 @@ Partial Public Class formMain
                             'ProgressBar
                             If maxCount \ 100 <> 0 Then  'nicht durch null, wenn es weniger als 100 Gruppen sind
                                 ' Same progress rule as for contacts.
-                                PercentRecors = CType(RecordCounter \ (maxCount / 100), Integer)
-                                If PercentRecors > 100 Then PercentRecors = 100
+                                PercentRecords = CType(RecordCounter \ (maxCount / 100), Integer)
+                                If PercentRecords > 100 Then PercentRecords = 100
                             Else
-                                PercentRecors = 0
+                                PercentRecords = 0
                             End If
                             'Aktualisierung nur wenn sich der Wert geändert hat
-                            If ActPercent <> PercentRecors Then
-                                ProgBar.Value = PercentRecors
+                            If ActPercent <> PercentRecords Then
+                                ProgBar.Value = PercentRecords
                                 Application.DoEvents()
-                                ActPercent = PercentRecors
+                                ActPercent = PercentRecords
                             End If
 
                             'Wert ermitteln
